@@ -1,7 +1,7 @@
 <%@ Page AutoEventWireup="false" CodeBehind="Question_Report.aspx.vb" Inherits="Questions_Question_Report" %>
 <!DOCTYPE html>
 <html>
-<head runat="server">
+<head>
     <meta charset="utf-8" />
     <title>Question Report</title>
     <script type="text/javascript">
