@@ -8,14 +8,15 @@ top=$PWD
 run=$top/.run
 mkdir -p "$run"
 sql() { mariadb --socket="$run/mysqld.sock" -uroot "$@"; }
+db_up() { mariadb-admin --socket="$run/mysqld.sock" -uroot ping >/dev/null 2>&1; }
 
-if ! mariadb-admin --socket="$run/mysqld.sock" -uroot ping >/dev/null 2>&1; then
+if ! db_up; then
     [ -d "$run/db/mysql" ] || mariadb-install-db --no-defaults --datadir="$run/db" --user=root >"$run/install-db.log"
     setsid mariadbd --no-defaults --datadir="$run/db" --socket="$run/mysqld.sock" --port=3307 \
         --bind-address=127.0.0.1 --user=root --pid-file="$run/mysqld.pid" \
         --log-error="$run/mysqld.log" </dev/null >/dev/null 2>&1 &
     for _ in $(seq 60); do
-        mariadb-admin --socket="$run/mysqld.sock" -uroot ping >/dev/null 2>&1 && break
+        db_up && break
         sleep 1
     done
 fi

@@ -6,14 +6,12 @@
     <title>Question Report</title>
     <script type="text/javascript">
         // field is the question's checkbox, or the list of them when it has several options.
-        function CheckAll(field) {
-            if (field.length === undefined) { field.checked = true; }
-            for (var i = 0; i < field.length; i++) { field[i].checked = true; }
+        function SetAll(field, checked) {
+            if (field.length === undefined) { field = [field]; }
+            for (var i = 0; i < field.length; i++) { field[i].checked = checked; }
         }
-        function UnCheckAll(field) {
-            if (field.length === undefined) { field.checked = false; }
-            for (var i = 0; i < field.length; i++) { field[i].checked = false; }
-        }
+        function CheckAll(field) { SetAll(field, true); }
+        function UnCheckAll(field) { SetAll(field, false); }
     </script>
 </head>
 <body>

@@ -22,7 +22,8 @@ Public Class QuestionReportTests
         For Each field In {"ddlProductLevel=" & shopID, "btnViewReport=View Report",
                            "ddlSDay=" & StartDate.Day, "ddlSMonth=" & StartDate.Month, "ddlSYear=" & StartDate.Year,
                            "ddlEDay=" & EndDate.Day, "ddlEMonth=" & EndDate.Month, "ddlEYear=" & EndDate.Year}.Concat(ticks)
-            fields.Add(KeyValuePair.Create(field.Split("="c)(0), field.Split("="c)(1)))
+            Dim nameAndValue() As String = field.Split("="c)
+            fields.Add(KeyValuePair.Create(nameAndValue(0), nameAndValue(1)))
         Next
         Return Client.PostAsync("Question_Report.aspx", New FormUrlEncodedContent(fields)).Result.Content.ReadAsStringAsync().Result
     End Function
