@@ -176,9 +176,9 @@ Partial Class Questions_Question_Report
         Dim strProductGroupCode As String
         Dim strString() As String
         ReDim strString(2)
-        ' An impossible date, such as day 31 of a 30-day month, throws here.
-        StartDate = New Date(ddlSYear.SelectedValue, ddlSMonth.SelectedValue, ddlSDay.SelectedValue)
-        EndDate = New Date(ddlEYear.SelectedValue, ddlEMonth.SelectedValue, ddlEDay.SelectedValue)
+        ' A day that the month lacks, such as day 31 of a 30-day month, becomes its last day.
+        StartDate = New Date(ddlSYear.SelectedValue, ddlSMonth.SelectedValue, Math.Min(CInt(ddlSDay.SelectedValue), Date.DaysInMonth(ddlSYear.SelectedValue, ddlSMonth.SelectedValue)))
+        EndDate = New Date(ddlEYear.SelectedValue, ddlEMonth.SelectedValue, Math.Min(CInt(ddlEDay.SelectedValue), Date.DaysInMonth(ddlEYear.SelectedValue, ddlEMonth.SelectedValue)))
         StopDate = EndDate.AddMonths(1)
         ' ReDim to -1 gives an empty array, so Length starts at 0 and each append below adds one
         ' slot.
@@ -825,14 +825,15 @@ Partial Class Questions_Question_Report
                     dr1("NO") = dtPrepairData.Rows(i)("NO")
                     dr1("QuestionName") = dtPrepairData.Rows(i)("QuestionName")
                     dr1("TotalItem") = dtPrepairData.Rows(i)("TotalItem")
-                    ' Share of the grand total. For example, 30 items out of 120 gives 25.00.
-                    dr1("PercentItem") = Format((dtPrepairData.Rows(i)("TotalItem") / TotalItemAll) * 100, "#,##0.00")
+                    ' Share of the grand total. For example, 30 items out of 120 gives 25.00. A zero
+                    ' grand total, when nothing matched, gives 0.00.
+                    dr1("PercentItem") = Format(If(TotalItemAll = 0, 0, (dtPrepairData.Rows(i)("TotalItem") / TotalItemAll) * 100), "#,##0.00")
                     dr1("TotalBill") = dtPrepairData.Rows(i)("TotalBill")
-                    dr1("PercentBill") = Format((dtPrepairData.Rows(i)("TotalBill") / TotalBillAll) * 100, "#,##0.00")
+                    dr1("PercentBill") = Format(If(TotalBillAll = 0, 0, (dtPrepairData.Rows(i)("TotalBill") / TotalBillAll) * 100), "#,##0.00")
                     dr1("TotalPrice") = dtPrepairData.Rows(i)("TotalPrice")
                     ' TotalPrice here is the formatted text stored earlier, converted back to a
                     ' number for the division.
-                    dr1("PercentPrice") = Format((dtPrepairData.Rows(i)("TotalPrice") / TotalPriceAll) * 100, "#,##0.00")
+                    dr1("PercentPrice") = Format(If(TotalPriceAll = 0, 0, (dtPrepairData.Rows(i)("TotalPrice") / TotalPriceAll) * 100), "#,##0.00")
                     dr1("AvgPerHead") = dtPrepairData.Rows(i)("AvgPerHead")
                     dr1("ItemPerBill") = dtPrepairData.Rows(i)("ItemPerBill")
                     dr1("LineType") = 1
@@ -952,18 +953,19 @@ Partial Class Questions_Question_Report
             End If
 
         Next
-        ' The work tables are dropped, created and filled in this order on the same connection.
+        ' The work tables are temporary, so each request's connection has its own. They are
+        ' dropped, created and filled in this order on the same connection.
         ' The final select reads TempQuestionData, so it must come after the insert.
-        strFinal = "Drop table If exists TempQuestionOrderData"
+        strFinal = "Drop temporary table If exists TempQuestionOrderData"
         objDB.sqlExecute(strFinal, objCnn)
         ' CREATE TABLE ... SELECT takes its columns from the select list built above.
-        strFinal = "create table TempQuestionOrderData " + strSqlDynamic
+        strFinal = "create temporary table TempQuestionOrderData " + strSqlDynamic
         objDB.sqlExecute(strFinal, objCnn)
 
-        objDB.sqlExecute("Drop table If exists TempQuestionData", objCnn)
+        objDB.sqlExecute("Drop temporary table If exists TempQuestionData", objCnn)
         ' This column list must match the insert below: five fixed columns, then one OptionID
         ' column per question in QDDID array order.
-        strFinal = "Create Table TempQuestionData(TransactionID int,ComputerID int,TotalBill int,TotalItem int,TotalPrice decimal(11,4)"
+        strFinal = "Create Temporary Table TempQuestionData(TransactionID int,ComputerID int,TotalBill int,TotalItem int,TotalPrice decimal(11,4)"
         For i = 0 To QDDID.Length - 1
             strFinal = strFinal + ",OptionID" + QDDID(i).ToString() + " int"
             OptionID = OptionID + ",OptionID" + QDDID(i).ToString()

@@ -4,7 +4,9 @@ Public Class QuestionReportTests
 
     Private Const Site As String = "http://127.0.0.1:8080/"
     Private ReadOnly StartDate As Date = Date.Today.AddDays(-20)
-    Private ReadOnly EndDate As Date = Date.Today.AddDays(-10)
+    Private EndDate As Date = Date.Today.AddDays(-10)
+    ' The end day as posted, which a test may set to a day that EndDate's month lacks.
+    Private EndDay As Integer = EndDate.Day
     Private ReadOnly Client As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer}) With {.BaseAddress = New Uri(Site)}
 
     Private Function GetPage(path As String) As String
@@ -21,7 +23,7 @@ Public Class QuestionReportTests
         Next
         For Each field In {"ddlProductLevel=" & shopID, "btnViewReport=View Report",
                            "ddlSDay=" & StartDate.Day, "ddlSMonth=" & StartDate.Month, "ddlSYear=" & StartDate.Year,
-                           "ddlEDay=" & EndDate.Day, "ddlEMonth=" & EndDate.Month, "ddlEYear=" & EndDate.Year}.Concat(ticks)
+                           "ddlEDay=" & EndDay, "ddlEMonth=" & EndDate.Month, "ddlEYear=" & EndDate.Year}.Concat(ticks)
             Dim nameAndValue() As String = field.Split("="c)
             fields.Add(KeyValuePair.Create(nameAndValue(0), nameAndValue(1)))
         Next
@@ -80,6 +82,11 @@ Public Class QuestionReportTests
                       "รวมทั้งสิ้น|6|100%|3|100%|240.00|100%|80.00|2.00"}, GridRows(html))
         Dim period As String = StartDate.ToString("d MMMM yyyy", CultureInfo.InvariantCulture) & "-" & EndDate.ToString("d MMMM yyyy", CultureInfo.InvariantCulture)
         Assert.Contains("รายงานวิเคราะห์ลูกค้า(ตามคำถาม-คำตอบ) S05:สาขาห้า <br/>(" & period & ")", html)
+        ' 31 February runs to the month's last day.
+        EndDate = New Date(Date.Today.Year, 2, 1)
+        EndDay = 31
+        period = StartDate.ToString("d MMMM yyyy", CultureInfo.InvariantCulture) & "-" & Date.DaysInMonth(Date.Today.Year, 2) & " February " & Date.Today.Year
+        Assert.Contains("(ตามคำถาม-คำตอบ) S05:สาขาห้า <br/>(" & period & ")", Report("5", "QDD0=102", "QDD1=201"))
     End Sub
 
     <Fact>
@@ -99,14 +106,21 @@ Public Class QuestionReportTests
     ' and 7 (not finished), and bill 1's drink and set lines do not.
     <Fact>
     Public Sub ViewReport_OneQuestionNumbersByOptionAndFiltersTheSales()
-        Assert.Equal({"ไม่ระบุ",
-                      "ชาย", "2|ชาย|3|50.00|2|66.67|150.00|62.50|75.00|1.50",
-                      "หญิง", "3|หญิง|3|50.00|1|33.33|90.00|37.50|90.00|3.00",
-                      "รวมทั้งสิ้น|6|100%|3|100%|240.00|100%|80.00|2.00"},
-                     GridRows(Report("5", "QDD0=101", "QDD0=102", "QDD0=103")))
-        Assert.Equal({"ชาย", "1|ชาย|11|100.00|1|100.00|1,100.00|100.00|1,100.00|11.00",
-                      "รวมทั้งสิ้น|11|100%|1|100%|1,100.00|100%|1,100.00|11.00"},
-                     GridRows(Report("7", "QDD0=102")))
+        Dim shop5() As String = {"ไม่ระบุ",
+                                 "ชาย", "2|ชาย|3|50.00|2|66.67|150.00|62.50|75.00|1.50",
+                                 "หญิง", "3|หญิง|3|50.00|1|33.33|90.00|37.50|90.00|3.00",
+                                 "รวมทั้งสิ้น|6|100%|3|100%|240.00|100%|80.00|2.00"}
+        Dim shop7() As String = {"ชาย", "1|ชาย|11|100.00|1|100.00|1,100.00|100.00|1,100.00|11.00",
+                                 "รวมทั้งสิ้น|11|100%|1|100%|1,100.00|100%|1,100.00|11.00"}
+        Assert.Equal(shop5, GridRows(Report("5", "QDD0=101", "QDD0=102", "QDD0=103")))
+        Assert.Equal(shop7, GridRows(Report("7", "QDD0=102")))
+        ' People who report at the same time each get their own shop's figures.
+        Dim together = Enumerable.Range(0, 10).Select(Function(n) Task.Factory.StartNew(Function() GridRows(
+            If(n Mod 2 = 0, New QuestionReportTests().Report("5", "QDD0=101", "QDD0=102", "QDD0=103"), New QuestionReportTests().Report("7", "QDD0=102"))),
+            TaskCreationOptions.LongRunning)).ToArray()
+        For n = 0 To 9
+            Assert.Equal(If(n Mod 2 = 0, shop5, shop7), together(n).Result)
+        Next
     End Sub
 
     <Fact>
