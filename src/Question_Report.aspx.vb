@@ -155,7 +155,7 @@ Partial Class Questions_Question_Report
         Dim StartDate As Date
         Dim EndDate As Date
         Dim StopDate As Date
-        Dim strDate As String
+        Dim strOptionList As String
         Dim dr As DataRow
         Dim dt As DataTable
         Dim dtPrepairData As DataTable
@@ -231,7 +231,7 @@ Partial Class Questions_Question_Report
         ds = PrepairColumn()
         dtPrepairData = ds.Tables("dtPrepairData")
         dtResult = ds.Tables("dtResult")
-        strDate = ""
+        strOptionList = ""
 
         ' Only one to five selected questions are handled, with one nested loop per question in
         ' selection order. With more than five, no rows are built and the grid shows the
@@ -241,8 +241,8 @@ Partial Class Questions_Question_Report
                 ' Both branches produce an array of option IDs; the else branch wraps a single ID
                 ' that has no comma.
                 If strarrQDDID(0).IndexOf(",") >= 0 Then
-                    strDate = strarrQDDID(0)
-                    strarrOptionID = strDate.Split(",")
+                    strOptionList = strarrQDDID(0)
+                    strarrOptionID = strOptionList.Split(",")
                 Else
                     ReDim Preserve strarrOptionID(-1)
                     ReDim Preserve strarrOptionID(strarrOptionID.Length)
@@ -318,8 +318,8 @@ Partial Class Questions_Question_Report
 
             Case 2
                 If strarrQDDID(0).IndexOf(",") >= 0 Then
-                    strDate = strarrQDDID(0)
-                    strarrOptionID = strDate.Split(",")
+                    strOptionList = strarrQDDID(0)
+                    strarrOptionID = strOptionList.Split(",")
                 Else
                     ReDim Preserve strarrOptionID(-1)
                     ReDim Preserve strarrOptionID(strarrOptionID.Length)
@@ -327,8 +327,8 @@ Partial Class Questions_Question_Report
                 End If
                 For i = 0 To strarrOptionID.Length - 1
                     If strarrQDDID(1).IndexOf(",") >= 0 Then
-                        strDate = strarrQDDID(1)
-                        strarrOptionID1 = strDate.Split(",")
+                        strOptionList = strarrQDDID(1)
+                        strarrOptionID1 = strOptionList.Split(",")
                     Else
                         ReDim Preserve strarrOptionID1(-1)
                         ReDim Preserve strarrOptionID1(strarrOptionID1.Length)
@@ -427,8 +427,8 @@ Partial Class Questions_Question_Report
 
             Case 3
                 If strarrQDDID(0).IndexOf(",") >= 0 Then
-                    strDate = strarrQDDID(0)
-                    strarrOptionID = strDate.Split(",")
+                    strOptionList = strarrQDDID(0)
+                    strarrOptionID = strOptionList.Split(",")
                 Else
                     ReDim Preserve strarrOptionID(-1)
                     ReDim Preserve strarrOptionID(strarrOptionID.Length)
@@ -436,8 +436,8 @@ Partial Class Questions_Question_Report
                 End If
                 For i = 0 To strarrOptionID.Length - 1
                     If strarrQDDID(1).IndexOf(",") >= 0 Then
-                        strDate = strarrQDDID(1)
-                        strarrOptionID1 = strDate.Split(",")
+                        strOptionList = strarrQDDID(1)
+                        strarrOptionID1 = strOptionList.Split(",")
                     Else
                         ReDim Preserve strarrOptionID1(-1)
                         ReDim Preserve strarrOptionID1(strarrOptionID1.Length)
@@ -467,8 +467,8 @@ Partial Class Questions_Question_Report
                     dtPrepairData.Rows.Add(dr)
                     For j = 0 To strarrOptionID1.Length - 1
                         If strarrQDDID(2).IndexOf(",") >= 0 Then
-                            strDate = strarrQDDID(2)
-                            strarrOptionID2 = strDate.Split(",")
+                            strOptionList = strarrQDDID(2)
+                            strarrOptionID2 = strOptionList.Split(",")
                         Else
                             ReDim Preserve strarrOptionID2(-1)
                             ReDim Preserve strarrOptionID2(strarrOptionID2.Length)
@@ -540,8 +540,8 @@ Partial Class Questions_Question_Report
 
             Case 4
                 If strarrQDDID(0).IndexOf(",") >= 0 Then
-                    strDate = strarrQDDID(0)
-                    strarrOptionID = strDate.Split(",")
+                    strOptionList = strarrQDDID(0)
+                    strarrOptionID = strOptionList.Split(",")
                 Else
                     ReDim Preserve strarrOptionID(-1)
                     ReDim Preserve strarrOptionID(strarrOptionID.Length)
@@ -549,8 +549,8 @@ Partial Class Questions_Question_Report
                 End If
                 For i = 0 To strarrOptionID.Length - 1
                     If strarrQDDID(1).IndexOf(",") >= 0 Then
-                        strDate = strarrQDDID(1)
-                        strarrOptionID1 = strDate.Split(",")
+                        strOptionList = strarrQDDID(1)
+                        strarrOptionID1 = strOptionList.Split(",")
                     Else
                         ReDim Preserve strarrOptionID1(-1)
                         ReDim Preserve strarrOptionID1(strarrOptionID1.Length)
@@ -580,8 +580,8 @@ Partial Class Questions_Question_Report
                     dtPrepairData.Rows.Add(dr)
                     For j = 0 To strarrOptionID1.Length - 1
                         If strarrQDDID(2).IndexOf(",") >= 0 Then
-                            strDate = strarrQDDID(2)
-                            strarrOptionID2 = strDate.Split(",")
+                            strOptionList = strarrQDDID(2)
+                            strarrOptionID2 = strOptionList.Split(",")
                         Else
                             ReDim Preserve strarrOptionID2(-1)
                             ReDim Preserve strarrOptionID2(strarrOptionID2.Length)
@@ -590,8 +590,8 @@ Partial Class Questions_Question_Report
 
                         For z = 0 To strarrOptionID2.Length - 1
                             If strarrQDDID(3).IndexOf(",") >= 0 Then
-                                strDate = strarrQDDID(3)
-                                strarrOptionID3 = strDate.Split(",")
+                                strOptionList = strarrQDDID(3)
+                                strarrOptionID3 = strOptionList.Split(",")
                             Else
                                 ReDim Preserve strarrOptionID3(-1)
                                 ReDim Preserve strarrOptionID3(strarrOptionID3.Length)
@@ -663,8 +663,8 @@ Partial Class Questions_Question_Report
                 Next
             Case 5
                 If strarrQDDID(0).IndexOf(",") >= 0 Then
-                    strDate = strarrQDDID(0)
-                    strarrOptionID = strDate.Split(",")
+                    strOptionList = strarrQDDID(0)
+                    strarrOptionID = strOptionList.Split(",")
                 Else
                     ReDim Preserve strarrOptionID(-1)
                     ReDim Preserve strarrOptionID(strarrOptionID.Length)
@@ -672,8 +672,8 @@ Partial Class Questions_Question_Report
                 End If
                 For i = 0 To strarrOptionID.Length - 1
                     If strarrQDDID(1).IndexOf(",") >= 0 Then
-                        strDate = strarrQDDID(1)
-                        strarrOptionID1 = strDate.Split(",")
+                        strOptionList = strarrQDDID(1)
+                        strarrOptionID1 = strOptionList.Split(",")
                     Else
                         ReDim Preserve strarrOptionID1(-1)
                         ReDim Preserve strarrOptionID1(strarrOptionID1.Length)
@@ -703,8 +703,8 @@ Partial Class Questions_Question_Report
                     dtPrepairData.Rows.Add(dr)
                     For j = 0 To strarrOptionID1.Length - 1
                         If strarrQDDID(2).IndexOf(",") >= 0 Then
-                            strDate = strarrQDDID(2)
-                            strarrOptionID2 = strDate.Split(",")
+                            strOptionList = strarrQDDID(2)
+                            strarrOptionID2 = strOptionList.Split(",")
                         Else
                             ReDim Preserve strarrOptionID2(-1)
                             ReDim Preserve strarrOptionID2(strarrOptionID2.Length)
@@ -713,8 +713,8 @@ Partial Class Questions_Question_Report
 
                         For z = 0 To strarrOptionID2.Length - 1
                             If strarrQDDID(3).IndexOf(",") >= 0 Then
-                                strDate = strarrQDDID(3)
-                                strarrOptionID3 = strDate.Split(",")
+                                strOptionList = strarrQDDID(3)
+                                strarrOptionID3 = strOptionList.Split(",")
                             Else
                                 ReDim Preserve strarrOptionID3(-1)
                                 ReDim Preserve strarrOptionID3(strarrOptionID3.Length)
@@ -722,8 +722,8 @@ Partial Class Questions_Question_Report
                             End If
                             For u = 0 To strarrOptionID3.Length - 1
                                 If strarrQDDID(4).IndexOf(",") >= 0 Then
-                                    strDate = strarrQDDID(4)
-                                    strarrOptionID4 = strDate.Split(",")
+                                    strOptionList = strarrQDDID(4)
+                                    strarrOptionID4 = strOptionList.Split(",")
                                 Else
                                     ReDim Preserve strarrOptionID4(-1)
                                     ReDim Preserve strarrOptionID4(strarrOptionID4.Length)
@@ -876,19 +876,19 @@ Partial Class Questions_Question_Report
 
                 strfillterData = "QDDID=" & dtQuestion.Rows(j)("QDDID")
                 drOption = dtQuestionSelect.Select(strfillterData)
-                strDate = ""
+                strOptionList = ""
                 If drOption.GetUpperBound(0) >= 0 Then
                     For k As Integer = 0 To drOption.Length - 1
-                        If strDate = "" Then
-                            strDate = drOption(k)("OptionName")
+                        If strOptionList = "" Then
+                            strOptionList = drOption(k)("OptionName")
                         Else
-                            strDate = strDate & "," & drOption(k)("OptionName")
+                            strOptionList = strOptionList & "," & drOption(k)("OptionName")
                         End If
                     Next
                     If strQuestionShow = "" Then
-                        strQuestionShow = "(" + strDate + ")"
+                        strQuestionShow = "(" + strOptionList + ")"
                     Else
-                        strQuestionShow = strQuestionShow + "," + "(" + strDate + ")"
+                        strQuestionShow = strQuestionShow + "," + "(" + strOptionList + ")"
                     End If
                 End If
             Next
