@@ -57,7 +57,7 @@ Partial Class Questions_Question_Report
             ' With no shops the list gets a single placeholder with value -1. QuestionReportData
             ' treats a non-positive shop ID as no shop filter.
             ddlProductLevel.Items.Insert(0, "--- No Shop ---")
-            ddlProductLevel.Items(0).Value = CStr(-1)
+            ddlProductLevel.Items(0).Value = "-1"
         End If
     End Sub
     ''' <summary>
@@ -1085,7 +1085,7 @@ Partial Class Questions_Question_Report
             If IsDBNull(DataBinder.Eval(e.Row.DataItem, "LineType")) = False Then
                 ' LineType 0 is an option heading, 1 a detail row and 2 the summary. Detail rows
                 ' keep the default style.
-                Dim LineType As Integer = CInt(CStr(DataBinder.Eval(e.Row.DataItem, "LineType")))
+                Dim LineType As Integer = CInt(DataBinder.Eval(e.Row.DataItem, "LineType"))
                 Select Case LineType
                     Case 0
                         'Line Option
