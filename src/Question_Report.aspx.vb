@@ -13,17 +13,11 @@ Partial Class Questions_Question_Report
     Implements System.Web.SessionState.IRequiresSessionState
     Dim objCnn As New MySqlConnection
     Dim objDB As New CDBUtil
-    Dim INVC As CultureInfo
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         objCnn = objDB.EstablishConnection()
         ' QuestionView runs on every request, postbacks included, before the first-load setup.
         QuestionView()
-        Dim INVC As CultureInfo = CultureInfo.InvariantCulture
-        Dim dt As New DataTable
-        Dim dtResult As New DataTable
-        Dim dtPrepairData As New DataTable
-
         If Page.IsPostBack = False Then
             DateDropdonwlist()
             ' SelectedValue must match a list value exactly, so the date lists need values written
@@ -154,7 +148,6 @@ Partial Class Questions_Question_Report
         Dim strOptionIDList As String = ""
         Dim StartDate As Date
         Dim EndDate As Date
-        Dim StopDate As Date
         Dim strOptionList As String
         Dim dr As DataRow
         Dim dt As DataTable
@@ -174,12 +167,9 @@ Partial Class Questions_Question_Report
         Dim drRecord() As DataRow
         Dim iNumber As Integer = 0
         Dim strProductGroupCode As String
-        Dim strString() As String
-        ReDim strString(2)
         ' A day that the month lacks, such as day 31 of a 30-day month, becomes its last day.
         StartDate = New Date(ddlSYear.SelectedValue, ddlSMonth.SelectedValue, Math.Min(CInt(ddlSDay.SelectedValue), Date.DaysInMonth(ddlSYear.SelectedValue, ddlSMonth.SelectedValue)))
         EndDate = New Date(ddlEYear.SelectedValue, ddlEMonth.SelectedValue, Math.Min(CInt(ddlEDay.SelectedValue), Date.DaysInMonth(ddlEYear.SelectedValue, ddlEMonth.SelectedValue)))
-        StopDate = EndDate.AddMonths(1)
         ' ReDim to -1 gives an empty array, so Length starts at 0 and each append below adds one
         ' slot.
         ReDim Preserve strarrQDDID(-1)
@@ -202,7 +192,6 @@ Partial Class Questions_Question_Report
         For i = 0 To dtQuestion.Rows.Count - 1
             strSearch = "QDD"
             strSearch &= i
-            QuestionValueList1(strSearch)
             If QuestionValueList1(strSearch) <> "" Then
                 ' intQDDID and strarrQDDID grow together, so entry k of each refers to the same
                 ' question. Only questions with at least one checked option are added.
